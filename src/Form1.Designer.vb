@@ -2,21 +2,6 @@
 Partial Class Form1
     Inherits System.Windows.Forms.Form
 
-    'Form overrides dispose to clean up the component list.
-    <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-        Try
-            If disposing AndAlso components IsNot Nothing Then
-                components.Dispose()
-            End If
-        Finally
-            MyBase.Dispose(disposing)
-        End Try
-    End Sub
-
-    'Required by the Windows Form Designer
-    Private components As System.ComponentModel.IContainer
-
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
         Me.OpenButton = New System.Windows.Forms.Button()
@@ -25,30 +10,18 @@ Partial Class Form1
         Me.ResultTextBox = New System.Windows.Forms.TextBox()
         Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog()
         Me.SuspendLayout()
-        '
-        'OpenButton
-        '
         Me.OpenButton.Location = New System.Drawing.Point(12, 12)
         Me.OpenButton.Name = "OpenButton"
         Me.OpenButton.Size = New System.Drawing.Size(75, 23)
         Me.OpenButton.Text = "Open..."
-        '
-        'SpacesCheckBox
-        '
         Me.SpacesCheckBox.Location = New System.Drawing.Point(100, 12)
         Me.SpacesCheckBox.Name = "SpacesCheckBox"
         Me.SpacesCheckBox.Size = New System.Drawing.Size(130, 23)
         Me.SpacesCheckBox.Text = "Recognize spaces"
-        '
-        'SingleLineCheckBox
-        '
         Me.SingleLineCheckBox.Location = New System.Drawing.Point(240, 12)
         Me.SingleLineCheckBox.Name = "SingleLineCheckBox"
         Me.SingleLineCheckBox.Size = New System.Drawing.Size(100, 23)
         Me.SingleLineCheckBox.Text = "Single line"
-        '
-        'ResultTextBox
-        '
         Me.ResultTextBox.Anchor = CType(15, System.Windows.Forms.AnchorStyles)
         Me.ResultTextBox.Font = New System.Drawing.Font("Courier New", 9.0!)
         Me.ResultTextBox.Location = New System.Drawing.Point(12, 45)
@@ -57,15 +30,7 @@ Partial Class Form1
         Me.ResultTextBox.ReadOnly = True
         Me.ResultTextBox.ScrollBars = System.Windows.Forms.ScrollBars.Vertical
         Me.ResultTextBox.Size = New System.Drawing.Size(460, 405)
-        '
-        'OpenFileDialog1
-        '
         Me.OpenFileDialog1.Filter = "BMP or TIFF images|*.bmp;*.tif;*.tiff"
-        '
-        'Form1
-        '
-        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(484, 462)
         Me.Controls.Add(Me.ResultTextBox)
         Me.Controls.Add(Me.SingleLineCheckBox)

@@ -14,10 +14,7 @@ Public Class Form1
         If OpenFileDialog1.ShowDialog() = DialogResult.OK Then ReadImage(OpenFileDialog1.FileName)
     End Sub
 
-    ''' <summary>
-    ''' Reads the image in the usual order of E13BDemo's calls and shows each line's chars, then each
-    ''' char with its confidence and rect. A negative result is shown with the call's name and ends the read.
-    ''' </summary>
+    ''' <summary>Reads the image in the order that E13BDemo's summary gives; a negative result ends the read.</summary>
     Public Sub ReadImage(ByVal fileName As String)
         Dim text As New System.Text.StringBuilder
         Dim dib, lines, length As Integer
