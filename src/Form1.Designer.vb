@@ -22,7 +22,7 @@ Partial Class Form1
         Me.SingleLineCheckBox.Name = "SingleLineCheckBox"
         Me.SingleLineCheckBox.Size = New System.Drawing.Size(100, 23)
         Me.SingleLineCheckBox.Text = "Single line"
-        Me.ResultTextBox.Anchor = CType(15, System.Windows.Forms.AnchorStyles)
+        Me.ResultTextBox.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         Me.ResultTextBox.Font = New System.Drawing.Font("Courier New", 9.0!)
         Me.ResultTextBox.Location = New System.Drawing.Point(12, 45)
         Me.ResultTextBox.Multiline = True
