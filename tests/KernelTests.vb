@@ -35,7 +35,7 @@ Public Class KernelTests
         Dim session As Integer
         E13B_Init(Nothing, Nothing, session)
         E13B_SetParameter(session, E13BPARAM_RECOGNIZESPACE, 1)
-        E13B_SetParameter(session, E13BPARAM_SYMBOL1 + 1, AscW("$"c))
+        E13B_SetParameter(session, E13BPARAM_SYMBOL2, AscW("$"c))
         Assert.Equal(E13B_INVALIDPARAMETER, E13B_SetParameter(session, 10, 1))
         E13B_Read(session, E13B_LoadImage(session, "sample.bmp"), False)
         Assert.Equal("9876D543U $0012$", Chars(session, 1))
