@@ -6,6 +6,7 @@
 #include <string.h>
 
 enum { NORESOURCE = -2, INVALIDHANDLE = -3, INVALIDDIB = -4, INVALIDLINE = -5, INVALIDPARAMETER = -6 };
+enum { E13BPARAM_RECOGNIZESPACE = 1, E13BPARAM_SYMBOL1 = 4, E13BPARAM_MULTISPECTRAL = 9 };
 typedef struct { int Top, Left, Right, Bottom; } E13B_RECT;
 typedef struct { unsigned int version; void *debug; int noThread, noCodecs; } StartupInput;
 int GdiplusStartup(unsigned long *token, const StartupInput *input, void *output);
@@ -66,7 +67,7 @@ int E13B_Done(int Session) {
 int E13B_SetParameter(int Session, int ParameterID, int ParameterValue) {
     Task *t = task(Session);
     if (!t) return INVALIDHANDLE;
-    if (ParameterID < 1 || ParameterID > 9) return INVALIDPARAMETER;
+    if (ParameterID < E13BPARAM_RECOGNIZESPACE || ParameterID > E13BPARAM_MULTISPECTRAL) return INVALIDPARAMETER;
     t->param[ParameterID] = ParameterValue;
     return 0;
 }
@@ -128,7 +129,7 @@ static void name(Task *t, Image *i, E13B_RECT r, char *c, float *confidence) {
         for (int cell = 0; cell < 63; cell++)
             agree += (shapes[k] >> (62 - cell) & 1) == i->ink[(r.Top + (cell / 7 * 2 + 1) * height / 18) * i->width +
                                                               r.Left + (cell % 7 * 2 + 1) * width / 14];
-        if (agree > best) best = agree, *c = k < 10 ? '0' + k : t->param[k - 6];
+        if (agree > best) best = agree, *c = k < 10 ? '0' + k : t->param[E13BPARAM_SYMBOL1 + k - 10];
     }
     *confidence = best / 63.0f;
 }
@@ -142,7 +143,7 @@ static void read_line(Task *t, Image *i, int top, int bottom) {
         while (r.Right + 1 < i->width && inked(i, r.Right + 1, top, r.Right + 1, bottom)) r.Right++;
         while (!inked(i, r.Left, r.Top, r.Right, r.Top)) r.Top++;
         while (!inked(i, r.Left, r.Bottom, r.Right, r.Bottom)) r.Bottom--;
-        if (t->param[1] && last >= 0 && x - last > wide) { /* a gap at least as wide as the character before */
+        if (t->param[E13BPARAM_RECOGNIZESPACE] && last >= 0 && x - last > wide) { /* a gap at least as wide as the character before */
             row->chars[row->length] = ' ', row->confidences[row->length] = 1;
             row->rects[row->length++] = (E13B_RECT){top, last + 1, x - 1, bottom};
         }
